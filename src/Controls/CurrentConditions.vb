@@ -231,15 +231,15 @@ Namespace Controls
                 .Write("</div>")
 
                 Dim sPressure As String = String.Empty
-                ' The service text is compared with resource values for the current UI culture. If
-                ' nothing matches, sPressure stays empty and only the number is shown. Icons 00,
+                ' PressureDescription holds a resource name from Provider.GetPresureIcon. If no
+                ' name matches, sPressure stays empty and only the number is shown. Icons 00,
                 ' 01 and 02 are steady, falling and rising.
                 Select Case oCurrentConditions.PressureDescription
-                    Case My.Resources.Weather.PressureSteady
+                    Case "PressureSteady"
                         sPressure = String.Format("<img src=""{0}00.png"" alt=""{1}"" title=""{1}"" class=""weather-presure-icon""/>", sOtherIcons, My.Resources.Weather.ResourceManager.GetString(oCurrentConditions.PressureDescription))
-                    Case My.Resources.Weather.PressureFalling
+                    Case "PressureFalling"
                         sPressure = String.Format("<img src=""{0}01.png"" alt=""{1}"" title=""{1}"" class=""weather-presure-icon""/>", sOtherIcons, My.Resources.Weather.ResourceManager.GetString(oCurrentConditions.PressureDescription))
-                    Case My.Resources.Weather.PressureRising
+                    Case "PressureRising"
                         sPressure = String.Format("<img src=""{0}02.png"" alt=""{1}"" title=""{1}"" class=""weather-presure-icon""/>", sOtherIcons, My.Resources.Weather.ResourceManager.GetString(oCurrentConditions.PressureDescription))
 
                 End Select
