@@ -26,11 +26,13 @@ Public Class ControlTests
 
     <Fact>
     Public Sub ForecastRendersABlockPerDayMarksTheLastAndShowsTheLegend()
-        Dim control As New Controls.Forecast With {.Location = Serve("CTL-FC", Document()), .Length = 2, .IconFolder = "img/"}
+        Dim named As XElement = Document()
+        named.<loc>.<dnam>.Value = "Paris <Orly>, France"
+        Dim control As New Controls.Forecast With {.Location = Serve("CTL-FC", named), .Length = 2, .IconFolder = "img/"}
 
         Dim html As String = Render(control)
 
-        Assert.Contains("<div class=""weather-location"">Paris</div>", html)
+        Assert.Contains("<div class=""weather-location"">Paris &lt;Orly&gt;</div>", html)
         Dim blocks As String() = Regex.Matches(html, "<div class=""weather-day( weather-day-last)?""><div class=""weather-day-title"">[^<]*<").Cast(Of Match).Select(Function(m) m.Value).ToArray
         Assert.Equal({String.Format("<div class=""weather-day""><div class=""weather-day-title"">{0}<", Text("Saturday")),
                       String.Format("<div class=""weather-day weather-day-last""><div class=""weather-day-title"">{0}<", Text("Sunday"))}, blocks)
@@ -59,9 +61,12 @@ Public Class ControlTests
     <Fact>
     Public Sub AServiceErrorRendersOnlyTheEncodedErrorDiv()
         Dim document As XElement = <error><err type="1">&lt;b&gt;No key&lt;/b&gt;</err></error>
-        Dim control As New Controls.CurrentConditions With {.Location = Serve("CTL-ERR", document)}
+        Dim current As New Controls.CurrentConditions With {.Location = Serve("CTL-ERR", document)}
+        Dim forecast As New Controls.Forecast With {.Location = Serve("CTL-ERR-FC", document)}
 
-        Assert.Equal("<div><div class=""weather-error"">&lt;b&gt;No key&lt;/b&gt;</div></div>", Render(control).Replace(vbLf, String.Empty).Replace(vbTab, String.Empty))
+        For Each control As UI.Control In {current, forecast}
+            Assert.Equal("<div><div class=""weather-error"">&lt;b&gt;No key&lt;/b&gt;</div></div>", Render(control).Replace(vbLf, String.Empty).Replace(vbTab, String.Empty))
+        Next
     End Sub
 
     <Fact>

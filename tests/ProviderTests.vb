@@ -24,6 +24,8 @@ Public Class ProviderTests
 
         Assert.Same(cc, Provider.GetCurrentConditions(id.ToLower, "p", "k", Units.Metric))
         Assert.Single(RequestsFor(id))
+        Provider.GetCurrentConditions(id, "p", "k", Units.Standard)
+        Assert.Contains("&unit=s", RequestsFor(id).Last)
     End Sub
 
     <Fact>
@@ -45,9 +47,10 @@ Public Class ProviderTests
                      {day.DayIcon, day.DayDescription, day.DayWindDirectionDescription, day.NightIcon, day.NightDescription, day.NightWindDirectionDescription})
         Assert.Equal(Today.AddHours(17).AddMinutes(32), fc.Days(1).Sunset)
 
-        Dim shortId As String = Serve("FC-SHORT", Document())
-        Provider.GetForecast(shortId, "p", "k", Units.Metric, 0)
-        Assert.Contains("&unit=m&dayf=1", Assert.Single(RequestsFor(shortId)))
+        Provider.GetForecast(id, "p", "k", Units.Standard, 0)
+        Assert.Contains("&unit=s&dayf=1", RequestsFor(id).Last)
+        Provider.GetForecast(id, "p", "k", Units.Metric, 0)
+        Assert.Contains("&unit=m&dayf=1", RequestsFor(id).Last)
     End Sub
 
     <Fact>

@@ -225,7 +225,7 @@ Namespace Controls
 					' Service error ocurred, write to client 
 					Dim err As Data.ServiceError = DirectCast(obj, Data.ServiceError)
 					.Write(String.Format("<div class=""weather-error"">"))
-					.Write(err.Description)
+					.Write(System.Web.HttpUtility.HtmlEncode(err.Description))
 					.Write(String.Format("</div>"))
 				Else
 					conditions = DirectCast(obj, Data.Forecast)
@@ -243,7 +243,7 @@ Namespace Controls
 
 
 					.Write(String.Format("<div class=""weather-location"">"))
-					.Write(conditions.Location)
+					.Write(System.Web.HttpUtility.HtmlEncode(conditions.Location))
 					.Write(String.Format("</div>"))
 
 					.Write(String.Format("<div class=""weather-days"">"))

@@ -40,8 +40,9 @@ Namespace Data
             ' the Try, including a Nothing location or no HttpContext outside a web request,
             ' becomes a ServiceError.
             Try
-                ' The location is upper-cased so that "abc" and "ABC" share one cache entry.
-                Dim cacheKay As String = String.Format("CurrentConditions-{0}", location.ToUpper)
+                ' The location is upper-cased so that "abc" and "ABC" share one cache entry. The
+                ' units are part of the key, so each unit system has its own entry.
+                Dim cacheKay As String = String.Format("CurrentConditions-{0}-{1}", location.ToUpper, units)
                 If Web.HttpContext.Current.Cache(cacheKay) Is Nothing Then
                     Dim baseUri As String = "http://xoap.weather.com/weather/local/{0}"
                     Dim doc As New XmlDocument
@@ -167,7 +168,7 @@ Namespace Data
         ''' that requires data update 7 times a day</remarks>
         Public Function GetForecast(ByVal location As String, ByVal partnerID As String, ByVal key As String, ByVal units As Units, ByVal length As Int16) As Object
             Try
-                Dim cacheKay As String = String.Format("Forecast-{0}", location.ToUpper)
+                Dim cacheKay As String = String.Format("Forecast-{0}-{1}-{2}", location.ToUpper, units, length)
                 If Web.HttpContext.Current.Cache(cacheKay) Is Nothing Then
                     Dim baseUri As String = "http://xoap.weather.com/weather/local/{0}"
                     Dim doc As New XmlDocument
