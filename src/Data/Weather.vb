@@ -42,12 +42,12 @@ Namespace Data
             Try
                 ' The location is upper-cased so that "abc" and "ABC" share one cache entry. The
                 ' units are part of the key, so each unit system has its own entry.
-                Dim cacheKay As String = String.Format("CurrentConditions-{0}-{1}", location.ToUpper, units)
-                If Web.HttpContext.Current.Cache(cacheKay) Is Nothing Then
+                Dim cacheKey As String = String.Format("CurrentConditions-{0}-{1}", location.ToUpper, units)
+                If Web.HttpContext.Current.Cache(cacheKey) Is Nothing Then
                     Dim baseUri As String = "http://xoap.weather.com/weather/local/{0}"
                     Dim doc As New XmlDocument
                     Dim header As XmlNode
-                    Dim location1 As XmlNode
+                    Dim locationNode As XmlNode
                     Dim current As XmlNode
                     Dim client As New WebClient
                     Dim sUnits As String
@@ -91,7 +91,7 @@ Namespace Data
                     ' throws, so the call returns a ServiceError.
                     header = doc.GetElementsByTagName("head")(0)
                     current = doc.GetElementsByTagName("cc")(0)
-                    location1 = doc.GetElementsByTagName("loc")(0)
+                    locationNode = doc.GetElementsByTagName("loc")(0)
 
                     Dim cc As New CurrentConditions
                     ' Each named child must exist. A missing one makes InnerText throw and fails
@@ -128,29 +128,29 @@ Namespace Data
                         cc.Icon = GetIcon("NA")
                     End If
 
-                    If location1.ChildNodes.Count > 0 Then
+                    If locationNode.ChildNodes.Count > 0 Then
                         ' Only the text before the first comma is kept, e.g. "Paris, France" gives
                         ' "Paris".
-                        cc.Location = location1("dnam").InnerText.Split(","c)(0)
-                        cc.Sunrise = GetTimeFromString(location1("sunr").InnerText)
-                        cc.Sunset = GetTimeFromString(location1("suns").InnerText)
-                        cc.Longitude = GetDecimalFromString(location1("lon").InnerText)
-                        cc.Latitude = GetDecimalFromString(location1("lat").InnerText)
+                        cc.Location = locationNode("dnam").InnerText.Split(","c)(0)
+                        cc.Sunrise = GetTimeFromString(locationNode("sunr").InnerText)
+                        cc.Sunset = GetTimeFromString(locationNode("suns").InnerText)
+                        cc.Longitude = GetDecimalFromString(locationNode("lon").InnerText)
+                        cc.Latitude = GetDecimalFromString(locationNode("lat").InnerText)
                     End If
                     client.Dispose()
                     ' The expiration is absolute, with no sliding window, so data is refetched at
                     ' least every 25 minutes. Error results return before this point and are never
                     ' cached.
-                    Web.HttpContext.Current.Cache.Insert(cacheKay, cc, Nothing, Now.AddMinutes(25), TimeSpan.Zero)
+                    Web.HttpContext.Current.Cache.Insert(cacheKey, cc, Nothing, Now.AddMinutes(25), TimeSpan.Zero)
 
                     Return cc
                 Else
-                    Return CType(Web.HttpContext.Current.Cache(cacheKay), CurrentConditions)
+                    Return CType(Web.HttpContext.Current.Cache(cacheKey), CurrentConditions)
                 End If
             Catch ex As Exception
                 Dim err As New ServiceError
                 err.Code = 0
-                err.Description = String.Format(My.Resources.Weather.UnexpectedError, ex.Message.ToString)
+                err.Description = String.Format(My.Resources.Weather.UnexpectedError, ex.Message)
                 Return err
             End Try
 
@@ -168,12 +168,12 @@ Namespace Data
         ''' that requires data update 7 times a day</remarks>
         Public Function GetForecast(ByVal location As String, ByVal partnerID As String, ByVal key As String, ByVal units As Units, ByVal length As Int16) As Object
             Try
-                Dim cacheKay As String = String.Format("Forecast-{0}-{1}-{2}", location.ToUpper, units, length)
-                If Web.HttpContext.Current.Cache(cacheKay) Is Nothing Then
+                Dim cacheKey As String = String.Format("Forecast-{0}-{1}-{2}", location.ToUpper, units, length)
+                If Web.HttpContext.Current.Cache(cacheKey) Is Nothing Then
                     Dim baseUri As String = "http://xoap.weather.com/weather/local/{0}"
                     Dim doc As New XmlDocument
                     Dim header As XmlNode
-                    Dim location1 As XmlNode
+                    Dim locationNode As XmlNode
                     Dim forecast As XmlNode
                     Dim client As New WebClient
                     Dim sUnits As String
@@ -199,7 +199,7 @@ Namespace Data
                     client.QueryString.Add("prod", "xoap")
                     client.QueryString.Add("cc", "*")
                     client.QueryString.Add("unit", sUnits)
-                    client.QueryString.Add("dayf", CInt(length))
+                    client.QueryString.Add("dayf", length)
                     xml = client.DownloadString(String.Format(baseUri, location))
 
                     doc.XmlResolver = Nothing
@@ -215,7 +215,7 @@ Namespace Data
                         Return err
                     End If
                     header = doc.GetElementsByTagName("head")(0)
-                    location1 = doc.GetElementsByTagName("loc")(0)
+                    locationNode = doc.GetElementsByTagName("loc")(0)
                     forecast = doc.GetElementsByTagName("dayf")(0)
 
                     Dim fc As New Forecast
@@ -228,8 +228,8 @@ Namespace Data
                         fc.UnitPresure = header("up").InnerText
                     End If
 
-                    If location1.ChildNodes.Count > 0 Then
-                        fc.Location = location1("dnam").InnerText.Split(","c)(0)
+                    If locationNode.ChildNodes.Count > 0 Then
+                        fc.Location = locationNode("dnam").InnerText.Split(","c)(0)
                     End If
                     If forecast.ChildNodes.Count > 0 Then
                         fc.LastUpdate = GetDateFromLSUP(forecast("lsup").InnerText)
@@ -270,15 +270,15 @@ Namespace Data
                     End If
                     client.Dispose()
                     ' 210 minutes is 3.5 hours, close to 7 refreshes in 24 hours.
-                    Web.HttpContext.Current.Cache.Insert(cacheKay, fc, Nothing, Now.AddMinutes(210), TimeSpan.Zero)
+                    Web.HttpContext.Current.Cache.Insert(cacheKey, fc, Nothing, Now.AddMinutes(210), TimeSpan.Zero)
                     Return fc
                 Else
-                    Return CType(Web.HttpContext.Current.Cache(cacheKay), Forecast)
+                    Return CType(Web.HttpContext.Current.Cache(cacheKey), Forecast)
                 End If
             Catch ex As Exception
                 Dim err As New ServiceError
                 err.Code = 0
-                err.Description = String.Format(My.Resources.Weather.UnexpectedError, ex.Message.ToString)
+                err.Description = String.Format(My.Resources.Weather.UnexpectedError, ex.Message)
                 Return err
             End Try
         End Function
@@ -309,7 +309,7 @@ Namespace Data
                                            CInt(timeParts(1)), _
                                            0)
             ' Adding 12 for PM gives 4 PM = 16:00 and 12 PM = 12:00, while 12 AM stays 0:00.
-            If components(2).ToString.Trim = "PM" Then
+            If components(2).Trim = "PM" Then
                 GetDateFromLSUP = GetDateFromLSUP.AddHours(12)
             End If
             Return GetDateFromLSUP
@@ -332,7 +332,7 @@ Namespace Data
                                              CInt(timeParts(0)) Mod 12, _
                                              CInt(timeParts(1)), _
                                              0)
-            If components(1).ToString.Trim = "PM" Then
+            If components(1).Trim = "PM" Then
                 GetTimeFromString = GetTimeFromString.Add(New TimeSpan(12, 0, 0))
             End If
             Return GetTimeFromString
@@ -370,13 +370,13 @@ Namespace Data
         End Function
 
         Private Function GetIcon(ByVal icon As String) As String
-            Dim icon1 As String = icon.ToString.Trim
+            Dim code As String = icon.Trim
             ' Single-digit codes are padded to two characters, e.g. "5" becomes "05", while "NA"
             ' is unchanged.
-            If icon1.Length = 1 Then
-                icon1 = String.Format("0{0}", icon1)
+            If code.Length = 1 Then
+                code = String.Format("0{0}", code)
             End If
-            Return icon1
+            Return code
         End Function
 
         Private Function GetPresureIcon(ByVal desc As String) As String
