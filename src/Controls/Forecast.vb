@@ -80,11 +80,11 @@ Namespace Controls
 			Get
 				' The stored value is read back through its string form. With no entry the default
 				' is Standard.
-				Dim i As String = CStr(ViewState.Item("Units"))
-				If (i Is Nothing) Then
+				Dim s As String = CStr(ViewState.Item("Units"))
+				If (s Is Nothing) Then
 					Return Data.Units.Standard
 				End If
-				Return CType(i, Data.Units)
+				Return CType(s, Data.Units)
 			End Get
 			Set(ByVal Value As Data.Units)
 				ViewState.Item("Units") = Value
@@ -137,11 +137,11 @@ Namespace Controls
 			Get
 				' Defaults to Png when never set. Only Png and Gif produce an img tag in
 				' RenderContents.
-				Dim i As String = CStr(ViewState.Item("WeatherIconType"))
-				If (i Is Nothing) Then
+				Dim s As String = CStr(ViewState.Item("WeatherIconType"))
+				If (s Is Nothing) Then
 					Return Data.IconTypes.Png
 				End If
-				Return CType(i, Data.IconTypes)
+				Return CType(s, Data.IconTypes)
 			End Get
 			Set(ByVal Value As Data.IconTypes)
 				ViewState.Item("WeatherIconType") = Value
@@ -218,8 +218,8 @@ Namespace Controls
 				' The provider returns either a ServiceError or a Forecast. Any other type makes
 				' the DirectCast below throw.
 				Dim obj As Object = Provider.GetForecast(Location, PartnerID, Key, Units, Length)
-				Dim conditions As Data.Forecast = Nothing
-				Dim items As String = String.Empty
+				Dim forecastData As Data.Forecast = Nothing
+				Dim rowTemplate As String = String.Empty
 
 				If (TypeOf (obj) Is Data.ServiceError) Then
 					' Service error ocurred, write to client 
@@ -228,7 +228,7 @@ Namespace Controls
 					.Write(System.Web.HttpUtility.HtmlEncode(err.Description))
 					.Write(String.Format("</div>"))
 				Else
-					conditions = DirectCast(obj, Data.Forecast)
+					forecastData = DirectCast(obj, Data.Forecast)
 
 					' Calculate path to icons
 					If Not IconFolder.EndsWith("/") Then
@@ -238,20 +238,19 @@ Namespace Controls
 						IconFolder = String.Format("{0}/", IconFolder)
 					End If
 					Dim weather_path As String = String.Format("{0}Weather/", IconFolder)
-					Dim moon_path As String = String.Format("{0}Moon/", IconFolder)
 					Dim support_path As String = String.Format("{0}Other/", IconFolder)
 
 
 					.Write(String.Format("<div class=""weather-location"">"))
-					.Write(System.Web.HttpUtility.HtmlEncode(conditions.Location))
+					.Write(System.Web.HttpUtility.HtmlEncode(forecastData.Location))
 					.Write(String.Format("</div>"))
 
 					.Write(String.Format("<div class=""weather-days"">"))
-					For Each day As Data.ForecastDay In conditions.Days
+					For Each day As Data.ForecastDay In forecastData.Days
 						' The test is by reference, so only the last list entry gets
 						' weather-day-last, unless the same object also sits earlier in the list.
 						' An empty list skips the loop, so Count - 1 is never used.
-						If (day Is conditions.Days.Item(conditions.Days.Count - 1)) Then
+						If (day Is forecastData.Days.Item(forecastData.Days.Count - 1)) Then
 							.Write(String.Format("<div class=""weather-day weather-day-last"">"))
 						Else
 							.Write(String.Format("<div class=""weather-day"">"))
@@ -279,7 +278,7 @@ Namespace Controls
 						.Write(String.Format("</div>"))
 						' Weather main content
 						.Write(String.Format("<div class=""weather-main-content"">"))
-						.Write(String.Format("<div class=""weather-temperature"">{0}&deg;{1}</div>", day.MaxTemperature, conditions.UnitTemperature))
+						.Write(String.Format("<div class=""weather-temperature"">{0}&deg;{1}</div>", day.MaxTemperature, forecastData.UnitTemperature))
 						.Write(String.Format("<div class=""weather-description"">{0}</div>", My.Resources.Weather.ResourceManager.GetString(day.DayDescription)))
 						.Write(String.Format("</div>"))
 						' Separator 
@@ -290,17 +289,17 @@ Namespace Controls
 						If Me.ShowDetails Then
 							' Placeholders are {0} label, {1}{2} value and unit suffix, and {3}
 							' row class. Rows alternate between the row and altrow classes.
-							items = "<tr class=""{3}""><td class=""weather-detail-label"">{0}:</td><td class=""weather-detail-data"">{1}{2}</td></tr>"
+							rowTemplate = "<tr class=""{3}""><td class=""weather-detail-label"">{0}:</td><td class=""weather-detail-data"">{1}{2}</td></tr>"
 							.Write(String.Format("<div class=""weather-detail-content"">"))
 							.Write(String.Format("<table cellpadding=""0"" cellspacing=""0"" width=""100%"">"))
-							.Write(String.Format(items, My.Resources.Weather.WindSpeed, day.DayWindSpeed, String.Format(" {0}", conditions.UnitSpeed), "weather-detail-data-row"))
-							.Write(String.Format(items, My.Resources.Weather.WindDirection, String.Format("{0}&deg;", day.DayWindDirection), String.Format(" {0}", Data.Provider.GetDirectionResource(day.DayWindDirectionDescription)), "weather-detail-data-altrow"))
+							.Write(String.Format(rowTemplate, My.Resources.Weather.WindSpeed, day.DayWindSpeed, String.Format(" {0}", forecastData.UnitSpeed), "weather-detail-data-row"))
+							.Write(String.Format(rowTemplate, My.Resources.Weather.WindDirection, String.Format("{0}&deg;", day.DayWindDirection), String.Format(" {0}", Data.Provider.GetDirectionResource(day.DayWindDirectionDescription)), "weather-detail-data-altrow"))
 							' "&#37;" is the percent sign.
-							.Write(String.Format(items, My.Resources.Weather.RelativeHumidity, day.DayRelativeHumidity, "&#37;", "weather-detail-data-row"))
-							.Write(String.Format(items, My.Resources.Weather.Precipitation, day.DayPrecipitation, "&#37;", "weather-detail-data-altrow"))
+							.Write(String.Format(rowTemplate, My.Resources.Weather.RelativeHumidity, day.DayRelativeHumidity, "&#37;", "weather-detail-data-row"))
+							.Write(String.Format(rowTemplate, My.Resources.Weather.Precipitation, day.DayPrecipitation, "&#37;", "weather-detail-data-altrow"))
 							' Sunrise appears only in the day block and Sunset only in the night
 							' block. Both use the current culture's short time.
-							.Write(String.Format(items, My.Resources.Weather.Sunrise, FormatDateTime(day.Sunrise, DateFormat.ShortTime), String.Empty, "weather-detail-data-row"))
+							.Write(String.Format(rowTemplate, My.Resources.Weather.Sunrise, FormatDateTime(day.Sunrise, DateFormat.ShortTime), String.Empty, "weather-detail-data-row"))
 							.Write(String.Format("</table>"))
 							.Write(String.Format("</div>"))
 						End If
@@ -320,7 +319,7 @@ Namespace Controls
 						.Write(String.Format("</div>"))
 						' Weather main content
 						.Write(String.Format("<div class=""weather-main-content"">"))
-						.Write(String.Format("<div class=""weather-temperature"">{0}&deg;{1}</div>", day.MinTemperature, conditions.UnitTemperature))
+						.Write(String.Format("<div class=""weather-temperature"">{0}&deg;{1}</div>", day.MinTemperature, forecastData.UnitTemperature))
 						.Write(String.Format("<div class=""weather-description"">{0}</div>", My.Resources.Weather.ResourceManager.GetString(day.NightDescription)))
 						.Write(String.Format("</div>"))
 						' Separator 
@@ -333,11 +332,11 @@ Namespace Controls
 							' both blocks must stay under the same ShowDetails test.
 							.Write(String.Format("<div class=""weather-detail-content"">"))
 							.Write(String.Format("<table cellpadding=""0"" cellspacing=""0"" width=""100%"">"))
-							.Write(String.Format(items, My.Resources.Weather.WindSpeed, day.NightWindSpeed, String.Format(" {0}", conditions.UnitSpeed), "weather-detail-data-row"))
-							.Write(String.Format(items, My.Resources.Weather.WindDirection, String.Format("{0}&deg;", day.NightWindDirection), String.Format(" {0}", Data.Provider.GetDirectionResource(day.NightWindDirectionDescription)), "weather-detail-data-altrow"))
-							.Write(String.Format(items, My.Resources.Weather.RelativeHumidity, day.NightRelativeHumidity, "&#37;", "weather-detail-data-row"))
-							.Write(String.Format(items, My.Resources.Weather.Precipitation, day.NightPrecipitation, "&#37;", "weather-detail-data-altrow"))
-							.Write(String.Format(items, My.Resources.Weather.Sunset, FormatDateTime(day.Sunset, DateFormat.ShortTime), String.Empty, "weather-detail-data-row"))
+							.Write(String.Format(rowTemplate, My.Resources.Weather.WindSpeed, day.NightWindSpeed, String.Format(" {0}", forecastData.UnitSpeed), "weather-detail-data-row"))
+							.Write(String.Format(rowTemplate, My.Resources.Weather.WindDirection, String.Format("{0}&deg;", day.NightWindDirection), String.Format(" {0}", Data.Provider.GetDirectionResource(day.NightWindDirectionDescription)), "weather-detail-data-altrow"))
+							.Write(String.Format(rowTemplate, My.Resources.Weather.RelativeHumidity, day.NightRelativeHumidity, "&#37;", "weather-detail-data-row"))
+							.Write(String.Format(rowTemplate, My.Resources.Weather.Precipitation, day.NightPrecipitation, "&#37;", "weather-detail-data-altrow"))
+							.Write(String.Format(rowTemplate, My.Resources.Weather.Sunset, FormatDateTime(day.Sunset, DateFormat.ShortTime), String.Empty, "weather-detail-data-row"))
 							.Write(String.Format("</table>"))
 							.Write(String.Format("</div>"))
 						End If
@@ -371,7 +370,7 @@ Namespace Controls
 					.Write(String.Format("</div>"))
 					.Write(String.Format("<div class=""weather-updatetime"">"))
 					' "f" gives the full date with short time, in the current culture.
-					.Write(Format(conditions.LastUpdate, "f"))
+					.Write(Format(forecastData.LastUpdate, "f"))
 					.Write(String.Format("</div>"))
 
 
