@@ -183,9 +183,9 @@ Namespace Controls
                 ' The provider is called on every render and returns either a ServiceError or a
                 ' Data.CurrentConditions. Any other type makes the CType below throw
                 ' InvalidCastException.
-                Dim oTemp As Object = Provider.GetCurrentConditions(Location, PartnerID, Key, Units)
-                If TypeOf (oTemp) Is ServiceError Then
-                    Dim oError As ServiceError = CType(oTemp, ServiceError)
+                Dim oResult As Object = Provider.GetCurrentConditions(Location, PartnerID, Key, Units)
+                If TypeOf (oResult) Is ServiceError Then
+                    Dim oError As ServiceError = CType(oResult, ServiceError)
                     .Write("<div class=""weather-error"">")
                     ' Service text is HTML-encoded, and no weather markup follows the error.
                     .Write(System.Web.HttpUtility.HtmlEncode(oError.Description))
@@ -194,7 +194,7 @@ Namespace Controls
                 End If
 
 
-                oCurrentConditions = CType(oTemp, Data.CurrentConditions)
+                oCurrentConditions = CType(oResult, Data.CurrentConditions)
 
                 ' Assigning through the property stores the slash in ViewState, so later renders
                 ' find it already there. An empty folder becomes "/", which makes every icon path
