@@ -3,8 +3,7 @@ Imports System.Web
 Namespace Data
 	''' <summary>
 	''' Plain holder for current observations. The numeric fields carry no unit, so read them with
-	''' the matching Unit string. No property validates or range-checks its value. The forecast
-	''' control uses this type only to pick the assembly for its logo resource.
+	''' the matching Unit string. No property validates or range-checks its value.
 	''' </summary>
 	Public Class CurrentConditions
 
